@@ -90,8 +90,8 @@ Public Class StampaTestoSuPdfTests
 
     <Fact>
     Public Sub ExtraStringsFollowTheirPageLists()
-        Dim none As String() = {"", "", "", "", ""}
-        Run(Line(MakePdf(3), "1", "0", {"One", "11", "300", "400", "1,3", "All", "9", "300", "300", "*", "None", "9", "300", "200", ""}.Concat(none).Concat(none).Concat(none).Concat(none).Concat({"Eight", "8", "100", "100", "2"}).ToArray()))
+        ' Groups 04 to 07 are left empty, so group 08 starts at parameter 55.
+        Run(Line(MakePdf(3), "1", "0", {"One", "11", "300", "400", "1,3", "All", "9", "300", "300", "*", "None", "9", "300", "200", ""}.Concat(Enumerable.Repeat("", 20)).Concat({"Eight", "8", "100", "100", "2"}).ToArray()))
 
         Dim pages As String() = {Page(1), Page(2), Page(3)}
         Assert.Matches(Drawn("0 0 0", 11, 305, 412, "One"), pages(0))
