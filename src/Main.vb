@@ -329,12 +329,12 @@ Public Class Main
                     ' An empty string skips its whole block, including its cover row.
                     If Me.pNuovaStringa01 <> "" Then
                         ' currPagina is a String, so the page number is compared as text in the
-                        ' Filter below.
+                        ' search below.
                         currPagina = i
-                        ' Filter returns the entries of the page list that contain currPagina;
-                        ' UBound is -1 when none do, so stato is True when at least one entry
-                        ' matches.
-                        stato = (UBound(Filter(nPag01, currPagina)) > -1)
+                        ' IndexOf is -1 unless an entry of the page list equals currPagina, so
+                        ' stato is True only when the page is listed: page 1 does not match an
+                        ' entry "10".
+                        stato = (Array.IndexOf(nPag01, currPagina) > -1)
                         ' A "*" counts as every page only when it is the first entry of the list.
                         If nPag01(0) = "*" Or stato = True Then
                             ' The value "1" draws the covers in black so their position can be
@@ -374,7 +374,7 @@ Public Class Main
                     ' change to one block has to be copied to all eight.
                     If Me.pNuovaStringa02 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag02, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag02, currPagina) > -1)
                         If nPag02(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -397,7 +397,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa03 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag03, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag03, currPagina) > -1)
                         If nPag03(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -420,7 +420,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa04 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag04, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag04, currPagina) > -1)
                         If nPag04(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -443,7 +443,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa05 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag05, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag05, currPagina) > -1)
                         If nPag05(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -466,7 +466,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa06 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag06, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag06, currPagina) > -1)
                         If nPag06(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -489,7 +489,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa07 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag07, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag07, currPagina) > -1)
                         If nPag07(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK
@@ -512,7 +512,7 @@ Public Class Main
                     End If
                     If Me.pNuovaStringa08 <> "" Then
                         currPagina = i
-                        stato = (UBound(Filter(nPag08, currPagina)) > -1)
+                        stato = (Array.IndexOf(nPag08, currPagina) > -1)
                         If nPag08(0) = "*" Or stato = True Then
                             If Me.pVisualizzaStringa = "1" Then
                                 watermarkFontColor = BaseColor.BLACK

@@ -90,8 +90,8 @@ Public Class StampaTestoSuPdfTests
 
     <Fact>
     Public Sub ExtraStringsFollowTheirPageLists()
-        ' Groups 04 to 07 are left empty, so group 08 starts at parameter 55.
-        Run(Line(MakePdf(3), "1", "0", {"One", "11", "300", "400", "1,3", "All", "9", "300", "300", "*", "None", "9", "300", "200", ""}.Concat(Enumerable.Repeat("", 20)).Concat({"Eight", "8", "100", "100", "2"}).ToArray()))
+        ' Groups 05 to 07 are left empty, so group 08 starts at parameter 55.
+        Run(Line(MakePdf(3), "1", "0", {"One", "11", "300", "400", "1,3", "All", "9", "300", "300", "*", "None", "9", "300", "200", "", "Ten", "9", "300", "100", "10,12"}.Concat(Enumerable.Repeat("", 15)).Concat({"Eight", "8", "100", "100", "2"}).ToArray()))
 
         Dim pages As String() = {Page(1), Page(2), Page(3)}
         Assert.Matches(Drawn("0 0 0", 11, 305, 412, "One"), pages(0))
@@ -100,6 +100,7 @@ Public Class StampaTestoSuPdfTests
         Assert.All(pages, Sub(p) Assert.Matches(Drawn("0 0 0", 9, 305, 312, "All"), p))
         Assert.All(pages, Sub(p) Assert.DoesNotContain("(None)", p))
         Assert.All(pages, Sub(p) Assert.DoesNotMatch(Cover(300, 200), p))
+        Assert.All(pages, Sub(p) Assert.DoesNotContain("(Ten)", p))
         Assert.Matches(Drawn("0 0 0", 8, 105, 112, "Eight"), pages(1))
         Assert.DoesNotContain("(Eight)", pages(0) & pages(2))
     End Sub
