@@ -111,10 +111,10 @@ Public Module U_Utility
 #Region " Gestione File .ini "
     Private Declare Unicode Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringW" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
     Private Declare Unicode Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringW" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Int32, ByVal lpFileName As String) As Int32
-    Public Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Long) As Long
-    Public Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Long) As Long
-    Public Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Long, ByVal lpBuffer As String) As Long
-    Public Declare Function SHGetFolderPath Lib "shfolder.dll" Alias "SHGetFolderPathA" (ByVal hWndOwner As Long, ByVal nFolder As Long, ByVal hToken As Long, ByVal dwReserved As Long, ByVal lpszPath As String) As Long
+    Public Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
+    Public Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
+    Public Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
+    Public Declare Function SHGetFolderPath Lib "shfolder.dll" Alias "SHGetFolderPathA" (ByVal hWndOwner As IntPtr, ByVal nFolder As Integer, ByVal hToken As IntPtr, ByVal dwReserved As Integer, ByVal lpszPath As String) As Integer
 
     Public Function Ini_GetKey(ByVal INIPath As String, ByVal SectionName As String, ByVal KeyName As String) As String
         Dim retVal As String = Space(1024)
@@ -220,7 +220,7 @@ Public Module U_Utility
         ' stringhe di lavoro
         timeString = ""
 
-        timeString = timeString & Format$(Now, "dd/MM/yyyy hh.mm.ss.ff") & " "
+        timeString = timeString & Format$(Now, "dd/MM/yyyy HH.mm.ss.ff") & " "
         timeString = timeString & iIdApplicazione.PadLeft(5)
         timeString = timeString & StringaErrore.PadLeft(7)
         timeString = timeString & iMessaggio
@@ -304,7 +304,7 @@ Public Module U_Utility
                 End If
             End If
             If Completo Then
-                Messaggio = Messaggio & "Date : [" & Format$(DateTime.Now, "dd/MM/yyyy hh.mm.ss") & "]" & Chr(13)
+                Messaggio = Messaggio & "Date : [" & Format$(DateTime.Now, "dd/MM/yyyy HH.mm.ss") & "]" & Chr(13)
                 Messaggio = Messaggio & "Program : [" & .Source & "]" & Chr(13)
                 Messaggio = Messaggio & "Message : [" & messg & "]"
             Else
@@ -554,8 +554,8 @@ Exit_Errore:
         Dim Nome As String
         Dim PosPunto As Integer
 
-        PosPunto = InStr(PathName, ".")
-        If PosPunto > 0 Then
+        PosPunto = InStrRev(PathName, ".")
+        If PosPunto > InStrRev(PathName, "\") Then
             Nome = Left(PathName, PosPunto - 1)
         Else
             Nome = PathName
@@ -569,8 +569,8 @@ Exit_Errore:
         Dim Nome As String
         Dim PosPunto As Integer
 
-        PosPunto = InStr(PathName, ".")
-        If PosPunto > 0 Then
+        PosPunto = InStrRev(PathName, ".")
+        If PosPunto > InStrRev(PathName, "\") Then
             Nome = Mid(PathName, PosPunto + 1, 10000)
         Else
             Nome = ""
@@ -857,7 +857,7 @@ Exit_Errore:
             messaggio = Left(messaggio, 250)
             Const alert_ADR As String = "http://alert.example/alert_add.asp"
             Dim url As String
-            url = alert_ADR & "?cliente=" & iCliente & "&applicazione=" & Diagnostics.Process.GetCurrentProcess.ProcessName & ".exe" & "&dataora=" & Format$(Now, "dd-MM-yyyy-HH-mm-ss") & "&messaggio=" & messaggio
+            url = alert_ADR & "?cliente=" & Uri.EscapeDataString(iCliente) & "&applicazione=" & Diagnostics.Process.GetCurrentProcess.ProcessName & ".exe" & "&dataora=" & Format$(Now, "dd-MM-yyyy-HH-mm-ss") & "&messaggio=" & Uri.EscapeDataString(messaggio)
             hwr = DirectCast(WebRequest.Create(url), System.Net.HttpWebRequest)
             hwr2 = hwr.GetResponse()
         Catch ex As Exception
@@ -935,8 +935,8 @@ Exit_Errore:
                     A1 = "+34" & A1
                 End If
             Case "FRANCE"
-                If Left(A1, 2) = "06" Then
-                    A1 = "+33" & A1
+                If Left(A1, 1) = "0" And Left(A1, 2) <> "00" Then
+                    A1 = "+33" & Mid(A1, 2)
                 End If
                 If Left(A1, 1) <> "+" And Left(A1, 2) <> "00" Then
                     A1 = "+33" & A1

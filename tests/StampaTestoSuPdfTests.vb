@@ -1,5 +1,6 @@
 ' Runs the built StampaTestoSuPdf.exe the way a calling program does: mono, the exe and the raw
-' bracketed line, on PDFs made here; then reads the written PDF and the log beside the exe.
+' bracketed line, on PDFs made here; then reads the written PDF and the log beside the exe. The
+' helpers of U_Utility that no job reaches are called directly.
 ' The tests share that log, so they stay in one class and run one after another.
 Public Class StampaTestoSuPdfTests
 
@@ -117,6 +118,24 @@ Public Class StampaTestoSuPdfTests
         Run(Line(src, "0.5", "2"))
         Assert.Matches("1 1 1 rg\s+/\S+ 52 Tf\s+" & Cover(50, 780), Page(1))
         Assert.Matches("/ca 0?\.5\b", File.ReadAllText(out))
+    End Sub
+
+    <Fact>
+    Public Sub PathnameExtensionIsWhatFollowsTheLastDotOfTheFileName()
+        Assert.Equal("C:\dati.2024\file.v2", U_Utility.Pathname_NoEstensione("C:\dati.2024\file.v2.pdf"))
+        Assert.Equal("pdf", U_Utility.Pathname_OnlyEstensione("C:\dati.2024\file.v2.pdf"))
+        Assert.Equal("C:\dati.2024\file", U_Utility.Pathname_NoEstensione("C:\dati.2024\file"))
+        Assert.Equal("", U_Utility.Pathname_OnlyEstensione("C:\dati.2024\file"))
+    End Sub
+
+    <Fact>
+    Public Sub FrenchNumberDropsTheTrunkZeroAfterTheCountryCode()
+        Dim mobile As String = "06 12 34 56 78"
+        Dim fixed As String = "01 23 45 67 89"
+        Assert.True(U_Utility.Verifica_e_Formatta_NumeroTelefono(mobile, "FRANCE"))
+        Assert.True(U_Utility.Verifica_e_Formatta_NumeroTelefono(fixed, "FRANCE"))
+        Assert.Equal("+33612345678", mobile)
+        Assert.Equal("+33123456789", fixed)
     End Sub
 
     <Fact>
