@@ -100,7 +100,7 @@ Public Class Main
     '--------------------------------------------
 
     Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        'scrive log: 3a) intestazione
+        'scrive log: intestazione
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", ".", False)
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "-----------------", False)
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "Start application", False)
@@ -203,14 +203,14 @@ Public Class Main
         pNuovaStringa08_pAsseY = Num_Cv_StToNum(ParametriParametro(58))
         pNuovaStringa08_pagine = ParametriParametro(59)
 
-        'scrive log: 3b)
+        'scrive log
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "Origine : " + labPdfOrigine.Text, False)
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "Destinazione : " + labPdfDestinazione.Text, False)
 
         'esegue stampa testo in pdf
         pElabora()
 
-        'scrive log: 3c)
+        'scrive log
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "End application", False)
         File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "-----------------", False)
 
@@ -229,7 +229,7 @@ Public Class Main
         ' item drawn.
         If AddWatermarkText(labPdfOrigine.Text, labPdfDestinazione.Text, labTesto.Text, Nothing, pDimensioneFontTitolo, Nothing, pOpacita, 45, pPosizione) Then
 
-            'scrive log: 3c)
+            'scrive log
             File_AddLog(Path_AddSlash(Application.StartupPath) & "StampaTestoSuPdfLog.txt", "TXTPDF", "Elaborazione riuscita.", False)
         End If
     End Sub
