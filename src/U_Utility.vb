@@ -242,7 +242,7 @@ Public Module U_Utility
         Dim iPos As Int32
 
         For iPos = 0 To iStr.Length - 1 Step 1
-            tmpS = CChar(iStr.Chars(iPos))
+            tmpS = iStr.Chars(iPos)
             aWriter.Write(tmpS)
         Next
 
@@ -340,10 +340,7 @@ Public Module U_Utility
 
 
     Public Function Get_WindowsTempDir() As String
-        Dim tmp As String
-
-        tmp = System.IO.Path.GetTempPath
-        Return tmp
+        Return System.IO.Path.GetTempPath
 
     End Function
 
@@ -595,21 +592,17 @@ Exit_Errore:
 #Region " Gestione Parametri delle command line "
 
     Public Sub Parametri_SeparaQuadre()
-        Const ParametriMaxCaratteri As Integer = 250
-
-        Const ParametriMaxNumero As Integer = Parametri_Max
         Dim Contatore As Integer
         Dim Parametri As String
         Dim NumeroParametro As Integer
         ParametriNumero = 0
 
-        For Contatore = 1 To ParametriMaxNumero
+        For Contatore = 1 To Parametri_Max
             ParametriParametro(Contatore) = ""
         Next
 
         NumeroParametro = 1
 
-        Parametri = ""
         Parametri = Command()
         If Parametri = "" Then Exit Sub
 
@@ -643,14 +636,11 @@ Exit_Errore:
 
 
     Function Verifica_P_Iva(ByVal Iva As String) As Integer
-        Dim Vuoto As Boolean
-        Dim Corretto As Integer
         Dim Indice As Integer
         Dim Tmp As Integer
         Dim Somma As Integer
         Dim Estremo As Integer
 
-        Vuoto = 0
         Verifica_P_Iva = 0
 
         If Len(Iva) <> 11 Then Exit Function
@@ -776,7 +766,7 @@ Exit_Errore:
             Str = RTrim(Str)
             Get_AllWindowsSpecialDir = Left(Str, Len(Str) - 1)
         Else
-            Get_AllWindowsSpecialDir = CStr(Nothing)
+            Get_AllWindowsSpecialDir = Nothing
         End If
     End Function
 
@@ -886,7 +876,6 @@ Exit_Errore:
     Public Function Verifica_e_Formatta_NumeroTelefono(ByRef oTel As String, ByVal iNaz As String) As Boolean
         Dim pos As Integer        ' Variabili di lavoro
         Dim A1 As String
-        Dim A2 As String
         Verifica_e_Formatta_NumeroTelefono = False       ' Inizializzazione a false, visto che è un booleano la 
         ' funzione ritornerà True se verrà trovato un prefisso "internazionalizzato"
 
