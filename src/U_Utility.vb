@@ -114,7 +114,7 @@ Public Module U_Utility
     Public Declare Function GetWindowsDirectory Lib "kernel32" Alias "GetWindowsDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Public Declare Function GetSystemDirectory Lib "kernel32" Alias "GetSystemDirectoryA" (ByVal lpBuffer As String, ByVal nSize As Integer) As Integer
     Public Declare Function GetTempPath Lib "kernel32" Alias "GetTempPathA" (ByVal nBufferLength As Integer, ByVal lpBuffer As String) As Integer
-    Public Declare Function SHGetFolderPath Lib "shfolder.dll" Alias "SHGetFolderPathA" (ByVal hWndOwner As IntPtr, ByVal nFolder As Integer, ByVal hToken As IntPtr, ByVal dwReserved As Integer, ByVal lpszPath As String) As Integer
+    Public Declare Function SHGetFolderPath Lib "shfolder.dll" Alias "SHGetFolderPathA" (ByVal hWndOwner As IntPtr, ByVal nFolder As Integer, ByVal hToken As IntPtr, ByVal dwFlags As Integer, ByVal lpszPath As String) As Integer
 
     Public Function Ini_GetKey(ByVal INIPath As String, ByVal SectionName As String, ByVal KeyName As String) As String
         Dim retVal As String = Space(1024)
@@ -761,7 +761,7 @@ Exit_Errore:
         Dim intResult As Int64
         Dim Str As String
         Str = Space(259)
-        intResult = SHGetFolderPath(0, iQuale, 0, 0, Str)
+        intResult = SHGetFolderPath(0, iQuale, 0, SHGFP_TYPE_CURRENT, Str)
         If intResult = 0 Then
             Str = RTrim(Str)
             Get_AllWindowsSpecialDir = Left(Str, Len(Str) - 1)
