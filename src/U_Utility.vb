@@ -695,42 +695,42 @@ Exit_Errore:
 
     Public Function U_Base64Decode(ByVal base64String)
 
-        Dim sOut, nGroup, pOut, [sByte], nBits, nBinary
+        Dim nChar, nLength, pGroup, nDigit, nBytes, nBinary
 
         base64String = _
               Replace(base64String, vbCrLf, "")
         base64String = Replace(base64String, vbTab, "")
         base64String = Replace(base64String, " ", "")
 
-        nGroup = Len(base64String)
+        nLength = Len(base64String)
 
-        If nGroup Mod 4 Then
+        If nLength Mod 4 Then
             Err.Raise(1, "Base64Decode", _
                       "Bad Base64 string.")
             Exit Function
         End If
 
-        For pOut = 1 To nGroup Step 4
+        For pGroup = 1 To nLength Step 4
 
-            nBits = 3
+            nBytes = 3
             nBinary = 0
 
-            For sOut = 0 To 3
-                [sByte] = Mid(base64String, pOut + sOut, 1)
-                If [sByte] = "=" Then
-                    nBits = nBits - 1
-                    [sByte] = 0
+            For nChar = 0 To 3
+                nDigit = Mid(base64String, pGroup + nChar, 1)
+                If nDigit = "=" Then
+                    nBytes = nBytes - 1
+                    nDigit = 0
                 Else
-                    [sByte] = InStr(Key, [sByte]) - 1
+                    nDigit = InStr(Key, nDigit) - 1
                 End If
 
-                If [sByte] = -1 Then
+                If nDigit = -1 Then
                     Err.Raise(2, "Base64Decode", _
                      "Bad character In Base64 string.")
                     Exit Function
                 End If
 
-                nBinary = nBinary * 64 + [sByte]
+                nBinary = nBinary * 64 + nDigit
 
             Next
 
@@ -741,7 +741,7 @@ Exit_Errore:
             res = Chr(CByte("&H" & Mid(nBinary, 1, 2))) _
                 & Chr(CByte("&H" & Mid(nBinary, 3, 2))) _
                 & Chr(CByte("&H" & Mid(nBinary, 5, 2)))
-            res = Left(res, nBits)
+            res = Left(res, nBytes)
             U_Base64Decode = U_Base64Decode & res
 
         Next
